@@ -1,0 +1,363 @@
+Imports System.Net
+Imports System.IO
+Imports Microsoft.Win32.Registry
+
+
+Public Class Form1
+
+    Dim is64 As Boolean = False
+    Dim DirFound As Boolean = False
+    Dim MsiDir As String = ""
+    Dim MainDir As String = "C:\CVPNC\"
+
+    Dim T1 As Threading.Thread
+
+
+    Private Delegate Sub AddItemCallBack1(ByVal item1 As String)
+    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+
+        is64 = Environment.Is64BitOperatingSystem
+
+        If is64 = True Then
+            If Directory.Exists("C:\CVPNC\vpnclient-winx64-msi-5.0.07.0440-k9") Then
+                DirFound = True
+                MsiDir = "C:\CVPNC\vpnclient-winx64-msi-5.0.07.0440-k9\vpnclient_setup.msi"
+            Else
+            End If
+        Else
+            If Directory.Exists("C:\CVPNC\vpnclient-win-msi-5.0.07.0410-k9") Then
+                DirFound = True
+                MsiDir = "C:\CVPNC\vpnclient-win-msi-5.0.07.0410-k9\vpnclient_setup.msi"
+            Else
+            End If
+        End If
+
+        Dim sc As New ServiceProcess.ServiceController("CVPND")
+
+        update_fields()
+
+    End Sub
+
+
+    Sub update_fields()
+
+        If is64 = True Then
+            Label1.Text = "x64 OS"
+        Else
+            Label1.Text = "x86 OS"
+        End If
+
+        If DirFound = True Then
+            Label2.Text = "Installation Dir found"
+        Else
+            Label2.Text = "Installation Dir missing"
+        End If
+
+        If My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\services\CVirtA", "DisplayName", Nothing) Is Nothing Then
+            Label3.Text = "Registry key Not Found"
+        Else
+            Label3.Text = "Registry Key: " & My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\services\CVirtA", "DisplayName", Nothing)
+        End If
+        Dim ServiceController1 = New ServiceProcess.ServiceController("CVPND")
+
+        Label4.Text = "Service " & ServiceController1.Status.ToString
+
+
+        Dim moSearcher As New System.Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_NetworkAdapter")
+
+        For Each moNic As System.Management.ManagementObject In moSearcher.Get()
+            If moNic("Name").ToString().Contains("Cisco Systems VPN Adapter") = True Then
+
+                Label5.Text = "Network adapter: " & moNic("Name").ToString()
+                Exit For
+            End If
+        Next
+    End Sub
+
+
+    Function Run_msi()
+        Dim ocal As New Process
+        ocal.StartInfo.FileName = "msiexec"
+
+        ocal.StartInfo.Arguments = "/fa " & MsiDir
+
+
+        ocal.Start()
+        ocal.WaitForExit()
+        Console.WriteLine(ocal.ExitCode)
+
+    End Function
+
+
+    Function Repair_Reg()
+        Dim TheSubKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\\CurrentControlSet\\services\\CVirtA", True)
+        ' 1 Check to see if the Subkey Exists 
+        If TheSubKey Is Nothing Then
+            ' Return -1 if SubKey does not exist 
+            Return -1
+        Else
+            Dim R As Integer = 0
+            Dim qwe As String = ""
+            If Not TheSubKey Is Nothing Then
+
+                qwe = TheSubKey.GetValue("DisplayName", "")
+                R = InStr(qwe, "Cisco Systems VPN Adapter", CompareMethod.Binary)
+                If R > 0 Then
+                    TheSubKey.SetValue("DisplayName", Mid(qwe, R))
+                End If
+                TheSubKey.Close()
+            End If
+        End If
+
+
+    End Function
+
+    Function Start_Service()
+        Dim sc As New ServiceProcess.ServiceController("CVPND")
+
+        If sc.Status = ServiceProcess.ServiceControllerStatus.Stopped Then
+            sc.Start()
+        End If
+        sc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running)
+        Console.WriteLine(sc.Status.ToString)
+
+    End Function
+
+    Private Function GetNetworkAdapterNames() As System.Collections.Generic.List(Of String)
+        Try
+            Dim moSearcher As New System.Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_NetworkAdapter")
+
+            For Each moNic As System.Management.ManagementObject In moSearcher.Get()
+                If moNic("Name").ToString().Contains("Cisco Systems VPN Adapter") = True Then
+                    SetNetworkCardStatus(CInt(moNic("DeviceID")), True)
+                    Exit For
+                End If
+            Next
+        Catch ex As System.Management.ManagementException
+            MessageBox.Show("An error occurred while querying for WMI data: " & ex.Message)
+        End Try
+    End Function
+
+
+    Private Sub SetNetworkCardStatus(ByVal nicId As Integer, ByVal enabled As Boolean)
+        Try
+            Dim nic As New System.Management.ManagementObject("root\CIMV2", String.Format("Win32_NetworkAdapter.DeviceID='{0}'", nicId.ToString()), Nothing)
+            Dim methodName As String = CStr(IIf(enabled, "enable", "disable"))
+            Dim outParams As System.Management.ManagementBaseObject = nic.InvokeMethod(methodName, Nothing, Nothing)
+        Catch ex As System.Management.ManagementException
+            MessageBox.Show("An error occurred while trying to execute the WMI method: " & ex.Message)
+        End Try
+    End Sub
+
+
+    Sub Get_files()
+        Try
+
+            If is64 = True Then
+                Dim newFolder As String = ""
+                System.IO.Directory.CreateDirectory("C:\CVPNC")
+                newFolder = "C:\CVPNC\"
+                System.IO.Directory.CreateDirectory("C:\CVPNC\vpnclient-winx64-msi-5.0.07.0440-k9")
+                Dim installDir As String = "C:\CVPNC\vpnclient-winx64-msi-5.0.07.0440-k9\"
+                Dim link As String = "http://support.vendor.example/pub/CVPNC/dneupdate64.msi" ' url here 
+                Dim path As String = newFolder & "dneupdate64.msi" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-winx64-msi-5.0.07.0440-k9/vpnclient_fc.mst" ' url here 
+                path = installDir & "vpnclient_fc.mst" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-winx64-msi-5.0.07.0440-k9/vpnclient_jp.mst" ' url here 
+                path = installDir & "vpnclient_jp.mst" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-winx64-msi-5.0.07.0440-k9/vpnclient_setup.exe" ' url here 
+                path = installDir & "vpnclient_setup.exe" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-winx64-msi-5.0.07.0440-k9/vpnclient_setup.txt" ' url here 
+                path = installDir & "vpnclient_setup.ini" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-winx64-msi-5.0.07.0440-k9/vpnclient_setup.msi" ' url here 
+                path = installDir & "vpnclient_setup.msi" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-winx64-msi-5.0.07.0440-k9/vpnclient_setup.pdf" ' url here 
+                path = installDir & "vpnclient_setup.pdf" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-winx64-msi-5.0.07.0440-k9/vpnclient_setup.sms" ' url here 
+                path = installDir & "vpnclient_setup.sms" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+            Else
+                Dim newFolder As String = ""
+                System.IO.Directory.CreateDirectory("C:\CVPNC")
+                newFolder = "C:\CVPNC\"
+                System.IO.Directory.CreateDirectory("C:\CVPNC\vpnclient-win-msi-5.0.07.0410-k9")
+                Dim installDir As String = "C:\CVPNC\vpnclient-win-msi-5.0.07.0410-k9\"
+                Dim link As String = "http://support.vendor.example/pub/CVPNC/dneupdate.msi" ' url here 
+                Dim path As String = newFolder & "dneupdate.msi" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/vpnclient_fc.mst" ' url here 
+                path = installDir & "vpnclient_fc.mst" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/vpnclient_jp.mst" ' url here 
+                path = installDir & "vpnclient_jp.mst" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/vpnclient_setup.exe" ' url here 
+                path = installDir & "vpnclient_setup.exe" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/vpnclient_setup.ini" ' url here 
+                path = installDir & "vpnclient_setup.ini" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/vpnclient_setup.msi" ' url here 
+                path = installDir & "vpnclient_setup.msi" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/vpnclient_setup.pdf" ' url here 
+                path = installDir & "vpnclient_setup.pdf" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/vpnclient_setup.sms" ' url here 
+                path = installDir & "vpnclient_setup.sms" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/DelayInst.exe" ' url here 
+                path = installDir & "DelayInst.exe" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/installservice.exe" ' url here 
+                path = installDir & "installservice.exe" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+                link = "http://support.vendor.example/pub/CVPNC/vpnclient-win-msi-5.0.07.0440-k9/sig.dat" ' url here 
+                path = installDir & "sig.dat" ' path where it will be saved 
+                AddTbx1("Downloading " & path)
+                Using wc As New WebClient()
+                    wc.DownloadFile(link, path)
+                End Using
+
+
+            End If
+            is64 = Environment.Is64BitOperatingSystem
+
+            If is64 = True Then
+                If Directory.Exists("C:\CVPNC\vpnclient-winx64-msi-5.0.07.0440-k9") Then
+                    DirFound = True
+                    MsiDir = "C:\CVPNC\vpnclient-winx64-msi-5.0.07.0440-k9\vpnclient_setup.msi"
+                End If
+            Else
+                If Directory.Exists("C:\CVPNC\vpnclient-win-msi-5.0.07.0410-k9") Then
+                    DirFound = True
+                    MsiDir = "C:\CVPNC\vpnclient-win-msi-5.0.07.0410-k9\vpnclient_setup.msi"
+
+                End If
+            End If
+
+
+        Catch ex As Exception
+
+        End Try
+        AddTbx1("Downloading finished")
+
+        Call_Repairs()
+    End Sub
+
+
+    Private Sub AddTbx1(ByVal item1 As String)
+        If Me.StatusStrip1.InvokeRequired Then
+            Dim d As New AddItemCallBack1(AddressOf AddTbx1)
+            Me.StatusStrip1.Invoke(d, New Object() {item1})
+        Else
+            ToolStripStatusLabel1.Text = item1
+        End If
+    End Sub
+
+
+    'Dangerous code. Use with care
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+
+        If DirFound = False Then
+
+            T1 = New Threading.Thread(AddressOf Get_files)
+            T1.Start()
+
+        Else
+            Dim s As String = MainDir
+            Directory.Delete(s, True)
+
+            T1 = New Threading.Thread(AddressOf Get_files)
+            T1.Start()
+        End If
+    End Sub
+
+    Private Sub Call_Repairs()
+        If Me.InvokeRequired Then
+            Me.Invoke(New Action(AddressOf Call_Repairs))
+            Exit Sub
+        End If
+
+        update_fields()
+        ToolStripStatusLabel1.Text = "Repairing installation..."
+        Run_msi()
+        ToolStripStatusLabel1.Text = "Repairing registry..."
+        Threading.Thread.Sleep("1500")
+        Repair_Reg()
+        ToolStripStatusLabel1.Text = "Starting Service..."
+        Threading.Thread.Sleep("1500")
+        Start_Service()
+        ToolStripStatusLabel1.Text = "Enabling Network Adapter..."
+        Threading.Thread.Sleep("1500")
+        GetNetworkAdapterNames()
+        ToolStripStatusLabel1.Text = "Finished"
+        update_fields()
+    End Sub
+End Class
