@@ -5,15 +5,25 @@ Imports Xunit
 Public Class StatusTests
 
     <Fact>
-    Public Sub Shows_the_state_of_the_broken_installation()
+    Public Sub Starts_with_the_state_of_the_broken_installation()
         TestMachine.Seed()
-        Using form = TestMachine.ShowForm()
-            Assert.Equal("x64 OS", form.Controls("Label1").Text)
-            Assert.Equal("Installation Dir missing", form.Controls("Label2").Text)
-            Assert.Equal("Registry Key: " & TestMachine.GetValue(TestMachine.CVirtAKey, "DisplayName"), form.Controls("Label3").Text)
-            Assert.Equal("Service Stopped", form.Controls("Label4").Text)
-            Assert.Equal("Network adapter: " & TestMachine.GetValue(TestMachine.VpnAdapterKey, "DriverDesc"), form.Controls("Label5").Text)
+        Dim labels As String() = Nothing
+        Using timer As New Timer() With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    timer.Stop()
+                    Dim form = Application.OpenForms(0)
+                    labels = {form.GetType().Name, form.Controls("Label1").Text, form.Controls("Label2").Text,
+                              form.Controls("Label3").Text, form.Controls("Label4").Text, form.Controls("Label5").Text}
+                    form.Close()
+                End Sub
+            timer.Start()
+            GetType(CVPNC_repair.Form1).Assembly.EntryPoint.Invoke(Nothing, {New String() {}})
         End Using
+
+        Assert.Equal({"Form1", "x64 OS", "Installation Dir missing",
+                      "Registry Key: " & TestMachine.GetValue(TestMachine.CVirtAKey, "DisplayName"), "Service Stopped",
+                      "Network adapter: " & TestMachine.GetValue(TestMachine.VpnAdapterKey, "DriverDesc")}, labels)
     End Sub
 
     <Fact>
