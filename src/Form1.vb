@@ -58,9 +58,13 @@ Public Class Form1
         Else
             Label3.Text = "Registry Key: " & My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SYSTEM\CurrentControlSet\services\CVirtA", "DisplayName", Nothing)
         End If
-        Dim ServiceController1 = New ServiceProcess.ServiceController("CVPND")
-
-        Label4.Text = "Service " & ServiceController1.Status.ToString
+        Using ServiceController1 = New ServiceProcess.ServiceController("CVPND")
+            Try
+                Label4.Text = "Service " & ServiceController1.Status.ToString
+            Catch ex As InvalidOperationException
+                Label4.Text = "Service not found"
+            End Try
+        End Using
 
 
         Dim moSearcher As New System.Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_NetworkAdapter")
@@ -113,13 +117,17 @@ Public Class Form1
     End Function
 
     Function Start_Service()
-        Dim sc As New ServiceProcess.ServiceController("CVPND")
-
-        If sc.Status = ServiceProcess.ServiceControllerStatus.Stopped Then
-            sc.Start()
-        End If
-        sc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running)
-        Console.WriteLine(sc.Status.ToString)
+        Using sc As New ServiceProcess.ServiceController("CVPND")
+            Try
+                If sc.Status = ServiceProcess.ServiceControllerStatus.Stopped Then
+                    sc.Start()
+                End If
+                sc.WaitForStatus(ServiceProcess.ServiceControllerStatus.Running, TimeSpan.FromSeconds(30))
+                Console.WriteLine(sc.Status.ToString)
+            Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is ServiceProcess.TimeoutException
+                Console.WriteLine(ex.Message)
+            End Try
+        End Using
 
     End Function
 

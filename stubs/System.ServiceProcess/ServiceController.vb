@@ -16,7 +16,16 @@ Namespace System.ServiceProcess
         Paused = 7
     End Enum
 
+    Public Class TimeoutException
+        Inherits SystemException
+
+        Public Sub New(message As String)
+            MyBase.New(message)
+        End Sub
+    End Class
+
     Public Class ServiceController
+        Implements IDisposable
 
         Private ReadOnly keyName As String
 
@@ -38,10 +47,18 @@ Namespace System.ServiceProcess
             End Using
         End Sub
 
-        Public Sub WaitForStatus(desiredStatus As ServiceControllerStatus)
+        Public Sub WaitForStatus(desiredStatus As ServiceControllerStatus, timeout As TimeSpan)
+            Dim deadline = DateTime.UtcNow + timeout
             Do While Status <> desiredStatus
+                If DateTime.UtcNow > deadline Then
+                    Throw New TimeoutException("The service did not reach the status " & desiredStatus.ToString() & " in time.")
+                End If
                 Threading.Thread.Sleep(250)
             Loop
+        End Sub
+
+        ' Each call opens and closes its own key: there is no handle to release.
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
 
         Private Function OpenKey(writable As Boolean) As RegistryKey

@@ -81,4 +81,17 @@ Public Class RepairTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub Start_Service_gives_up_on_a_stuck_or_missing_service()
+        Using form As New CVPNC_repair.Form1()
+            Using key = Registry.LocalMachine.OpenSubKey(TestMachine.CVPNDKey, True)
+                key.SetValue("Status", ServiceProcess.ServiceControllerStatus.StartPending, RegistryValueKind.DWord)
+            End Using
+            Assert.True(Threading.Tasks.Task.Run(Sub() form.Start_Service()).Wait(TimeSpan.FromSeconds(60)))
+
+            Registry.LocalMachine.DeleteSubKeyTree(TestMachine.CVPNDKey)
+            form.Start_Service()
+        End Using
+    End Sub
+
 End Class

@@ -27,13 +27,15 @@ Public Class StatusTests
     End Sub
 
     <Fact>
-    Public Sub Shows_a_missing_registry_key_and_a_found_installation_folder()
+    Public Sub Shows_a_missing_registry_key_and_service_and_a_found_installation_folder()
         TestMachine.Seed()
         Registry.LocalMachine.DeleteSubKeyTree(TestMachine.CVirtAKey)
+        Registry.LocalMachine.DeleteSubKeyTree(TestMachine.CVPNDKey)
         IO.Directory.CreateDirectory("C:\CVPNC\vpnclient-winx64-msi-5.0.07.0440-k9")
         Using form = TestMachine.ShowForm()
             Assert.Equal("Registry key Not Found", form.Controls("Label3").Text)
             Assert.Equal("Installation Dir found", form.Controls("Label2").Text)
+            Assert.Equal("Service not found", form.Controls("Label4").Text)
         End Using
     End Sub
 

@@ -7,6 +7,7 @@ Imports Microsoft.Win32
 Module TestMachine
 
     Public Const CVirtAKey As String = "SYSTEM\CurrentControlSet\services\CVirtA"
+    Public Const CVPNDKey As String = "SYSTEM\CurrentControlSet\services\CVPND"
     Public Const VpnAdapterKey As String = "SYSTEM\CurrentControlSet\Control\Class\{4D36E972-E325-11CE-BFC1-08002BE10318}\0007"
 
     Public ReadOnly Stubs As String = StubsFolder()
