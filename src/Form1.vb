@@ -312,7 +312,8 @@ Public Class Form1
 
 
         Catch ex As Exception
-
+            AddTbx1("Downloading failed: " & ex.Message)
+            Exit Sub
         End Try
         AddTbx1("Downloading finished")
 
@@ -340,7 +341,12 @@ Public Class Form1
 
         Else
             Dim s As String = MainDir
-            Directory.Delete(s, True)
+            Try
+                Directory.Delete(s, True)
+            Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
+                MessageBox.Show("An error occurred while deleting " & s & ": " & ex.Message)
+                Exit Sub
+            End Try
 
             T1 = New Threading.Thread(AddressOf Get_files)
             T1.Start()
@@ -348,24 +354,19 @@ Public Class Form1
     End Sub
 
     Private Sub Call_Repairs()
-        If Me.InvokeRequired Then
-            Me.Invoke(New Action(AddressOf Call_Repairs))
-            Exit Sub
-        End If
-
-        update_fields()
-        ToolStripStatusLabel1.Text = "Repairing installation..."
+        Me.Invoke(New Action(AddressOf update_fields))
+        AddTbx1("Repairing installation...")
         Run_msi()
-        ToolStripStatusLabel1.Text = "Repairing registry..."
+        AddTbx1("Repairing registry...")
         Threading.Thread.Sleep("1500")
         Repair_Reg()
-        ToolStripStatusLabel1.Text = "Starting Service..."
+        AddTbx1("Starting Service...")
         Threading.Thread.Sleep("1500")
         Start_Service()
-        ToolStripStatusLabel1.Text = "Enabling Network Adapter..."
+        AddTbx1("Enabling Network Adapter...")
         Threading.Thread.Sleep("1500")
         GetNetworkAdapterNames()
-        ToolStripStatusLabel1.Text = "Finished"
-        update_fields()
+        AddTbx1("Finished")
+        Me.Invoke(New Action(AddressOf update_fields))
     End Sub
 End Class

@@ -27,13 +27,17 @@ Public Class RepairTests
         Using form = TestMachine.ShowForm()
             Dim status = CType(form.Controls("StatusStrip1"), StatusStrip).Items(0)
             CType(form.Controls("Button1"), Button).PerformClick()
+            Dim seen As New List(Of String)
             Dim deadline = DateTime.Now.AddSeconds(60)
             Do Until status.Text = "Finished" OrElse DateTime.Now > deadline
                 Application.DoEvents()
+                seen.Add(status.Text)
                 Threading.Thread.Sleep(20)
             Loop
 
             Assert.Equal("Finished", status.Text)
+            ' The window goes on answering while the repair runs.
+            Assert.Contains("Starting Service...", seen)
             For Each file In VendorServerFixture.X64Files
                 Assert.Equal(file, IO.File.ReadAllText(SavedAs(file)))
             Next
@@ -64,20 +68,17 @@ Public Class RepairTests
     End Sub
 
     <Fact>
-    Public Sub A_file_missing_on_the_server_stops_the_downloads_but_not_the_repairs()
+    Public Sub A_file_missing_on_the_server_stops_the_downloads_and_the_repairs()
         Dim missing = VendorServerFixture.X64Files(3)
         vendor.Serve(missing)
         Using form = TestMachine.ShowForm()
-            Dim statuses As New List(Of String)
             Dim status = CType(form.Controls("StatusStrip1"), StatusStrip).Items(0)
-            AddHandler status.TextChanged, Sub() statuses.Add(status.Text)
             form.Get_files()
 
             Assert.True(IO.File.Exists(SavedAs(VendorServerFixture.X64Files(2))))
             Assert.False(IO.File.Exists(SavedAs(VendorServerFixture.X64Files(4))))
-            Assert.Equal({"Downloading finished", "Repairing installation..."}, statuses.SkipWhile(Function(s) s <> "Downloading finished").Take(2))
-            Assert.Equal("Finished", status.Text)
-            Assert.Equal("Service Running", form.Controls("Label4").Text)
+            Assert.StartsWith("Downloading failed: ", status.Text)
+            Assert.False(IO.File.Exists("msiexec.log"))
         End Using
     End Sub
 
