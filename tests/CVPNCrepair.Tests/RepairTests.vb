@@ -29,7 +29,8 @@ Public Class RepairTests
             CType(form.Controls("Button1"), Button).PerformClick()
             Dim seen As New List(Of String)
             Dim deadline = DateTime.Now.AddSeconds(60)
-            Do Until status.Text = "Finished" OrElse DateTime.Now > deadline
+            ' The last update_fields comes after "Finished": wait for its Label4 as well.
+            Do Until (status.Text = "Finished" AndAlso form.Controls("Label4").Text = "Service Running") OrElse DateTime.Now > deadline
                 Application.DoEvents()
                 seen.Add(status.Text)
                 Threading.Thread.Sleep(20)
