@@ -80,15 +80,15 @@ Public Class Form1
 
 
     Function Run_msi()
-        Dim ocal As New Process
-        ocal.StartInfo.FileName = "msiexec"
+        Dim msiProcess As New Process
+        msiProcess.StartInfo.FileName = "msiexec"
 
-        ocal.StartInfo.Arguments = "/fa " & MsiDir
+        msiProcess.StartInfo.Arguments = "/fa " & MsiDir
 
 
-        ocal.Start()
-        ocal.WaitForExit()
-        Console.WriteLine(ocal.ExitCode)
+        msiProcess.Start()
+        msiProcess.WaitForExit()
+        Console.WriteLine(msiProcess.ExitCode)
 
     End Function
 
@@ -101,13 +101,13 @@ Public Class Form1
             Return -1
         Else
             Dim R As Integer = 0
-            Dim qwe As String = ""
+            Dim displayName As String = ""
             If Not TheSubKey Is Nothing Then
 
-                qwe = TheSubKey.GetValue("DisplayName", "")
-                R = InStr(qwe, "Cisco Systems VPN Adapter", CompareMethod.Binary)
+                displayName = TheSubKey.GetValue("DisplayName", "")
+                R = InStr(displayName, "Cisco Systems VPN Adapter", CompareMethod.Binary)
                 If R > 0 Then
-                    TheSubKey.SetValue("DisplayName", Mid(qwe, R))
+                    TheSubKey.SetValue("DisplayName", Mid(displayName, R))
                 End If
                 TheSubKey.Close()
             End If
@@ -131,7 +131,7 @@ Public Class Form1
 
     End Function
 
-    Private Function GetNetworkAdapterNames() As System.Collections.Generic.List(Of String)
+    Private Function EnableNetworkAdapter() As System.Collections.Generic.List(Of String)
         Try
             Dim moSearcher As New System.Management.ManagementObjectSearcher("root\CIMV2", "SELECT * FROM Win32_NetworkAdapter")
 
@@ -365,7 +365,7 @@ Public Class Form1
         Start_Service()
         AddTbx1("Enabling Network Adapter...")
         Threading.Thread.Sleep("1500")
-        GetNetworkAdapterNames()
+        EnableNetworkAdapter()
         AddTbx1("Finished")
         Me.Invoke(New Action(AddressOf update_fields))
     End Sub
