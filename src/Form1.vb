@@ -32,8 +32,6 @@ Public Class Form1
             End If
         End If
 
-        Dim sc As New ServiceProcess.ServiceController("CVPND")
-
         update_fields()
 
     End Sub
@@ -151,7 +149,7 @@ Public Class Form1
         Try
             Dim nic As New System.Management.ManagementObject("root\CIMV2", String.Format("Win32_NetworkAdapter.DeviceID='{0}'", nicId.ToString()), Nothing)
             Dim methodName As String = CStr(IIf(enabled, "enable", "disable"))
-            Dim outParams As System.Management.ManagementBaseObject = nic.InvokeMethod(methodName, Nothing, Nothing)
+            nic.InvokeMethod(methodName, Nothing, Nothing)
         Catch ex As System.Management.ManagementException
             MessageBox.Show("An error occurred while trying to execute the WMI method: " & ex.Message)
         End Try
@@ -340,11 +338,10 @@ Public Class Form1
             T1.Start()
 
         Else
-            Dim s As String = MainDir
             Try
-                Directory.Delete(s, True)
+                Directory.Delete(MainDir, True)
             Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is UnauthorizedAccessException
-                MessageBox.Show("An error occurred while deleting " & s & ": " & ex.Message)
+                MessageBox.Show("An error occurred while deleting " & MainDir & ": " & ex.Message)
                 Exit Sub
             End Try
 
@@ -358,13 +355,13 @@ Public Class Form1
         AddTbx1("Repairing installation...")
         Run_msi()
         AddTbx1("Repairing registry...")
-        Threading.Thread.Sleep("1500")
+        Threading.Thread.Sleep(1500)
         Repair_Reg()
         AddTbx1("Starting Service...")
-        Threading.Thread.Sleep("1500")
+        Threading.Thread.Sleep(1500)
         Start_Service()
         AddTbx1("Enabling Network Adapter...")
-        Threading.Thread.Sleep("1500")
+        Threading.Thread.Sleep(1500)
         EnableNetworkAdapter()
         AddTbx1("Finished")
         Me.Invoke(New Action(AddressOf update_fields))
