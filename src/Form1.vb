@@ -93,7 +93,7 @@ Public Class Form1
 
     Function Repair_Reg()
         Dim TheSubKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\services\CVirtA", True)
-        ' 1 Check to see if the Subkey Exists 
+        ' Check to see if the Subkey Exists 
         If TheSubKey Is Nothing Then
             ' Return -1 if SubKey does not exist 
             Return -1
